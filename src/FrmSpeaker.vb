@@ -159,7 +159,7 @@ Public Class FrmSpeaker
 
             ipath = Application.ExecutablePath
 
-            pos = InStrRev(ipath, "\")
+            pos = InStrRev(ipath, System.IO.Path.DirectorySeparatorChar)
             ipath = Mid(ipath, 1, pos - 1)
 
             Thread.CurrentThread.Name = "Speaker Main"
