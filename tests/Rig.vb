@@ -61,10 +61,15 @@ Public Class Rig
         speaker.StandardInput.WriteLine(words)
     End Sub
 
-    ''' <summary>Types a line on the stand-in and returns its answer to that call.</summary>
+    ''' <summary>Types a line on the stand-in.</summary>
+    Public Sub Send(ByVal line As String)
+        server.StandardInput.WriteLine(line)
+    End Sub
+
+    ''' <summary>Types a call on the stand-in and returns its answer.</summary>
     Public Function Type(ByVal line As String) As String
         Dim from As Integer = Count(ServerLines)
-        server.StandardInput.WriteLine(line)
+        Send(line)
         Dim i As Integer = WaitFor(ServerLines, "", from, Function(l) l.StartsWith("ANSWER") OrElse l.StartsWith("ERROR"))
         Return ServerLines(i).Substring(ServerLines(i).IndexOf(": ") + 2)
     End Function
