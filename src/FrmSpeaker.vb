@@ -1746,6 +1746,18 @@ Public Class FrmSpeaker
     End Sub
 
     Private Sub ConfigChangeTimer_Tick(ByVal sender As Object, ByVal e As System.EventArgs) Handles ConfigChangeTimer.Tick
+        If ConfigChangePending Then
+            ConfigChangePending = False
+            Dim oFile As String = gWorkingDir & "\Grammar\" & "Grammar_" & gLocalHostName.Trim & "#" & gInstanceName.Trim & "_Final.xml"
+            If System.IO.File.Exists(oFile) Then
+                Try
+                    System.IO.File.Delete(oFile)
+                Catch ex As Exception
+
+                End Try
+            End If
+            If ConnectionStatus = connection_modes.MODE_CONNECTED Then gsapi.Init()
+        End If
     End Sub
 #End Region
     Public Sub New()
