@@ -283,12 +283,12 @@ Namespace SpeechLib
                     If id = "fmt " Then
                         r.ReadBytes(8)
                         byteRate = r.ReadInt32()
-                        r.ReadBytes(size - 12)
+                        r.BaseStream.Seek(size - 12, SeekOrigin.Current)
                     ElseIf id = "data" Then
                         If size <= 0 OrElse size > r.BaseStream.Length Then size = CInt(r.BaseStream.Length - r.BaseStream.Position)
                         Return If(byteRate > 0, size / byteRate, 0)
                     Else
-                        r.ReadBytes(size)
+                        r.BaseStream.Seek(size, SeekOrigin.Current)
                     End If
                 Loop
             End Using

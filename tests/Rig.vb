@@ -70,8 +70,28 @@ Public Class Rig
     Public Function Type(ByVal line As String) As String
         Dim from As Integer = Count(ServerLines)
         Send(line)
-        Dim i As Integer = WaitFor(ServerLines, "", from, Function(l) l.StartsWith("ANSWER") OrElse l.StartsWith("ERROR"))
-        Return ServerLines(i).Substring(ServerLines(i).IndexOf(": ") + 2)
+        Dim method As String = " " & line.Split(" "c)(0) & ": "
+        Dim i As Integer = WaitFor(ServerLines, method, from, Function(l) l.StartsWith("ANSWER") OrElse l.StartsWith("ERROR"))
+        Return ServerLines(i).Substring(ServerLines(i).IndexOf(method) + method.Length)
+    End Function
+
+    ''' <summary>Runs a tool (xdotool, ImageMagick's import) on the display and returns what it prints.</summary>
+    Public Shared Function Tool(ByVal exe As String, ByVal args As String) As String
+        Dim p As Process = Process.Start(New ProcessStartInfo(exe, args) With {.UseShellExecute = False, .RedirectStandardOutput = True})
+        Dim output As String = p.StandardOutput.ReadToEnd()
+        p.WaitForExit()
+        Return output.Trim()
+    End Function
+
+    ''' <summary>Clicks the screen at x, y; a window seeded at 0, 0 has its client area there.</summary>
+    Public Shared Sub Click(ByVal x As Integer, ByVal y As Integer)
+        Tool("xdotool", "mousemove " & x & " " & y & " click 1")
+        Thread.Sleep(500)
+    End Sub
+
+    ''' <summary>Whether the balloon shows: its light yellow at the screen's bottom right.</summary>
+    Public Shared Function BalloonShown() As Boolean
+        Return Tool("import", "-window root -crop 1x1+1000+740 txt:-").Contains("LightYellow")
     End Function
 
     Public Shared Function Count(ByVal lines As List(Of String)) As Integer
@@ -98,6 +118,14 @@ Public Class Rig
             Thread.Sleep(100)
         Loop
     End Function
+
+    Public Shared Sub Until(ByVal condition As Func(Of Boolean), Optional ByVal seconds As Integer = 20)
+        Dim limit As DateTime = DateTime.Now.AddSeconds(seconds)
+        Do Until condition()
+            If DateTime.Now > limit Then Throw New Xunit.Sdk.XunitException("Waited " & seconds & " s in vain.")
+            Thread.Sleep(200)
+        Loop
+    End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
         For Each p As Process In {speaker, server}
