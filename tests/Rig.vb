@@ -52,8 +52,17 @@ Public Class Rig
         server.WaitForExit()
     End Sub
 
+    ''' <summary>Starts Speaker.exe with its grammar file of an earlier run removed.</summary>
     Public Sub StartSpeaker(ByVal instance As String)
+        File.Delete(Path.Combine(Folder, "Grammar", "Grammar_" & Net.Dns.GetHostName() & "#" & instance & "_Final.xml"))
         speaker = Start("Speaker.exe", instance, SpeakerLines)
+    End Sub
+
+    ''' <summary>Starts Speaker.exe and waits until it has logged in and set up its recognition.</summary>
+    Public Sub StartConnected(ByVal instance As String)
+        StartSpeaker(instance)
+        WaitFor(ServerLines, "CALL SetAttentionPhrases(")
+        Thread.Sleep(2000)
     End Sub
 
     ''' <summary>Says a line into Speaker's microphone stand-in (its standard input).</summary>

@@ -11,8 +11,7 @@ Public Class SpeakerFixture
         Rig.Seed("Calls", "lMainLeft", "0", "lMainTop", "0", "gAutoConnectTimeout", "1")
         Rig.Seed("Default", "NTimeToStay", "1500")
         R.StartServer()
-        R.StartSpeaker("Calls")
-        Rig.WaitFor(R.ServerLines, "CALL SetAttentionPhrases(")
+        R.StartConnected("Calls")
     End Sub
 
     ''' <summary>A file on the stand-in's side: a tone of seconds (a WAV), or size random bytes.</summary>
