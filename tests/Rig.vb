@@ -65,6 +65,10 @@ Public Class Rig
         Thread.Sleep(2000)
     End Sub
 
+    Public Function SpeakerExited() As Boolean
+        Return speaker.HasExited
+    End Function
+
     ''' <summary>Says a line into Speaker's microphone stand-in (its standard input).</summary>
     Public Sub Say(ByVal words As String)
         speaker.StandardInput.WriteLine(words)
