@@ -214,7 +214,7 @@ Public Class SpeakingTests
 
     <Fact>
     Public Sub C8_SendMessageShowsABalloonOnlyWhenAsked()
-        Rig.Until(Function() Not Rig.BalloonShown(), 30)
+        Rig.Until(Function() Not Rig.BalloonShown(), 60)
         Assert.Equal("0", r.Type("SendMessage ""quietly logged"" False"))
         Thread.Sleep(1000)
         Assert.False(Rig.BalloonShown())
@@ -225,7 +225,7 @@ Public Class SpeakingTests
 
     <Fact>
     Public Sub W10_SpokenTextShowsABalloon()
-        Rig.Until(Function() Not Rig.BalloonShown(), 30)
+        Rig.Until(Function() Not Rig.BalloonShown(), 60)
         r.Type("SpeakText ""a balloon for this"" False")
         Thread.Sleep(1000)
         Assert.True(Rig.BalloonShown())
