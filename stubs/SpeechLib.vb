@@ -154,14 +154,10 @@ Namespace SpeechLib
         Public AudioOutputStream As SpFileStream
 
         Public Sub New()
-            Dim all As SpObjectTokens = GetVoices()
-            For Each t As ISpeechObjectToken In all
-                If t.Id = "en-us" Then Voice = t
-            Next
-            If Voice Is Nothing AndAlso all.Count > 0 Then Voice = all(0)
+            Voice = GetVoices().Item(0)
         End Sub
 
-        ''' <summary>espeak-ng's voices: id the language code, description the voice name.</summary>
+        ''' <summary>espeak-ng's voices, its American English first: id the language code, description the voice name.</summary>
         Public Function GetVoices(Optional ByVal RequiredAttributes As String = "", Optional ByVal OptionalAttributes As String = "") As ISpeechObjectTokens
             SyncLock voices
                 If voices.Count = 0 Then
@@ -170,6 +166,9 @@ Namespace SpeechLib
                         Dim f() As String = line.Split(New Char() {" "c}, StringSplitOptions.RemoveEmptyEntries)
                         If f.Length >= 4 Then voices.Add(New SpObjectToken(f(1), f(3).Replace("_"c, " "c)))
                     Next
+                    ' The default voice first, as the engine lists it.
+                    Dim english As ISpeechObjectToken = voices.Find(Function(t) t.Id = "en-us")
+                    If english IsNot Nothing Then voices.Remove(english) : voices.Insert(0, english)
                 End If
             End SyncLock
             Return voices
