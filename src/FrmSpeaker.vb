@@ -358,7 +358,7 @@ Public Class FrmSpeaker
             End If
 
             Try
-                client = ScsServiceClientBuilder.CreateClient(Of ISpeechAPI)(New ScsTcpEndPoint(svr, 10401), Me)
+                client = ScsServiceClientBuilder.CreateClient(Of ISpeechAPI)(New ScsTcpEndPoint(svr, gPortNumber), Me)
             Catch ex As Exception
                 MsgBox("Error creating connection setup: " & ex.Message)
             End Try

@@ -30,6 +30,17 @@ Public Class ConnectionTests
     End Sub
 
     <Fact>
+    Public Sub W2_ConnectsOnThePortSetInOptions()
+        Using r As New Rig
+            Rig.Seed("Port", "gPortNumber", "10402")
+            r.StartServer("--port 10402")
+            r.StartSpeaker("Port")
+            Dim login As Integer = Rig.WaitFor(r.ServerLines, "CALL Connect(")
+            Rig.WaitFor(r.ServerLines, "CALL SetAttentionPhrases(", login)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub W3_ReconnectsAfterADroppedConnectionAForcedDisconnectAndALostRecord()
         Using r As New Rig
             Rig.Seed("W3", "gAutoConnectTimeout", "1")
