@@ -17,7 +17,7 @@ Public Class FrmSpeaker
     Implements IFromSpeaker
 
 
-    Private NotifyQ As New Queue
+    Private NotifyQ As Queue = Queue.Synchronized(New Queue)
     Private NotifyThread As Thread
     Public Shared MREV_Notify As New ManualResetEvent(False)    'used to signal a new notification
 
@@ -428,9 +428,9 @@ Public Class FrmSpeaker
                     ShowNotification(NDX.title, NDX.message)
                     Thread.Sleep(2000)
                 Else
-                    res = MREV_Notify.Reset()
                     'wait here until a new notification is queued
                     res = MREV_Notify.WaitOne()
+                    res = MREV_Notify.Reset()
                 End If
 
             Loop
@@ -690,7 +690,7 @@ Public Class FrmSpeaker
                         res = gSpeakHost.version()
                     Catch ex As Exception
                         WriteLog("Error attempting to connect to server, please check your connection options:" & vbCrLf & ex.Message)
-                        UpdateStatus("Not Connected")
+                        DisconnectNow()
                         ConnectRunning = False
                         Exit Sub
                     End Try
@@ -1030,7 +1030,7 @@ Public Class FrmSpeaker
                     System.IO.File.WriteAllBytes(fn2, System.Text.Encoding.Default.GetBytes(b))
                 Catch ex As Exception
                     Try
-                        fn2 = Replace(fn2, ".", "1.", 1)
+                        fn2 = fn2.Insert(InStrRev(fn2, ".") - 1, "1")
                         System.IO.File.WriteAllBytes(fn2, System.Text.Encoding.Default.GetBytes(b))
                     Catch ex2 As Exception
                         'this should not happen, but it does
@@ -1095,7 +1095,7 @@ Public Class FrmSpeaker
         If Me.InvokeRequired Then
             Me.Invoke(New SpeakTextDelegate(AddressOf SpeakTextLocal), New Object() {message, False})
         Else
-            gsapi.Speak(message, False)
+            SpeakTextLocal(message, False)
         End If
     End Sub
 
@@ -1314,14 +1314,14 @@ Public Class FrmSpeaker
     Public Sub SpeakToFile(ByVal txt As String, ByVal fname As String, Optional ByVal voice As String = "") Implements HomeSeerAPI.IFromSpeaker.SpeakToFile
 
         Try
-            If spTemp.TTSInitialized Then
+            If Not spTemp.TTSInitialized Then
                 spTemp.InitTTS()
             End If
             Dim dev As String
             For Each Token In spTemp.GetVoiceList
                 dev = Token.GetDescription(0)
                 If UCase(dev) = voice.ToUpper Then
-                    spTemp.SetVoice(Token.GetDescription(0))
+                    spVoice.Voice = Token
                     WriteLog("Voice was set to " & Token.GetDescription(0))
                     Exit For
                 End If
@@ -1340,6 +1340,10 @@ Public Class FrmSpeaker
 
         Catch ex As Exception
             WriteLog("Error speaking to file: " & ex.Message)
+            Try
+                spFile.Close()
+            Catch
+            End Try
         End Try
 
     End Sub

@@ -264,7 +264,7 @@ Module globals
             For Each itm As String In My.Application.CommandLineArgs
                 If itm Is Nothing Then Continue For
                 If String.IsNullOrEmpty(itm.Trim) Then
-                    args = itm
+                    Continue For
                 Else
                     args &= " " & itm
                 End If
@@ -408,6 +408,8 @@ Module globals
         Dim fNo As Short
         On Error Resume Next
         fNo = FreeFile()
+        ' Binary mode writes over an existing file without shortening it, so it goes first.
+        System.IO.File.Delete(fname)
         FileOpen(fNo, fname, OpenMode.Binary, OpenAccess.Write)
         FilePut(fNo, data)
         FileClose(fNo)

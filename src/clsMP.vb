@@ -143,13 +143,13 @@ Public Class clsMP
 
                 Dim i As Integer
                 ' DoEvents lets the ActiveX player advance while waiting in 10 ms steps, up to 500
-                ' passes (5000 ms counted, more in real time). The body runs once before the test,
-                ' so a state other than playing after the first pass ends the wait early.
+                ' passes (5000 ms counted, more in real time). The player is still transitioning
+                ' while it opens the file, and IsPlaying counts that as playing.
                 Do
                     Windows.Forms.Application.DoEvents()
                     System.Threading.Thread.Sleep(10)
                     i += 10
-                Loop While (mp1.playState = WMPLib.WMPPlayState.wmppsPlaying And i < 5000)
+                Loop While (IsPlaying() And i < 5000)
             End If
             'Restore default sound card
             RestoreSoundCard()

@@ -394,6 +394,10 @@ Public Class sapi
     ''' </summary>
     Public Sub Init()
         On Error Resume Next
+        ' Both timers raise Elapsed on the form's thread, as the recognition events and the
+        ' form's own calls run, so their listen mode changes never overlap.
+        TmrListen.SynchronizingObject = gMainForm
+        TmrCommands.SynchronizingObject = gMainForm
         gPhrasesChanged = True
         ' RebuildVR reapplies ListenMode, so it is set before that call.
         If gIsListening = True Then Me.ListenMode = listen_modes.MODE_ATTENTION

@@ -113,4 +113,12 @@ Public Class SettingsTests
         Assert.Equal("", ini.GetFile("three", "a"))
     End Sub
 
+    <Fact>
+    Public Sub SaveToFileReplacesLongerContent()
+        Dim file As String = Path.GetTempFileName()
+        SaveToFile(file, "a longer first content")
+        SaveToFile(file, "short")
+        Assert.Equal("short", IO.File.ReadAllText(file))
+    End Sub
+
 End Class

@@ -157,6 +157,10 @@ Public Class SpeakingTests
         r.Type("SpeakToFile ""one two three four five six seven eight"" " & target)
         Dim seconds As Double = SpeechLib.SpVoice.WaveSeconds(target)
         Assert.InRange(seconds, 2.0, 8.0)
+
+        Dim h As Integer = Heard()
+        r.Type("SpeakToFile ""guten tag"" " & target & " German")
+        Rig.WaitFor(r.SpeakerLines, "[speech] German into " & target, h)
     End Sub
 
     <Fact>
