@@ -269,7 +269,7 @@ Public Class FrmOptions
     ''' This applies the unsaved choices to the engine, and Cancel does not restore the earlier
     ''' ones.
     ''' </summary>
-    Private Sub btnTTSTest_Click_1(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnTTSTest.Click
+    Private Sub btnTTSTest_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnTTSTest.Click
         btnTTSTest.Enabled = False
         gsapi.SetVoice(Me.VoiceCB.SelectedItem)
         gsapi.SetSpeed(Me.RateSldr.Value)

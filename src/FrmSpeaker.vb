@@ -124,21 +124,21 @@ Public Class FrmSpeaker
     Private Sub MYExceptionHandler(ByVal sender As Object, ByVal e As System.UnhandledExceptionEventArgs)
         Dim ex As Exception
         ex = e.ExceptionObject
-        Dim form1 As New FrmError
-        form1.TxtMessage.Text = ex.Message & vbCrLf & ex.StackTrace
-        Dim ret As DialogResult = form1.ShowDialog()
+        Dim FrmE As New FrmError
+        FrmE.TxtMessage.Text = ex.Message & vbCrLf & ex.StackTrace
+        Dim ret As DialogResult = FrmE.ShowDialog()
     End Sub
 
     Private Sub MYThreadHandler(ByVal sender As Object, ByVal e As System.Threading.ThreadExceptionEventArgs)
         Dim ex As Exception
         ex = e.Exception
 
-        Dim form1 As New FrmError
-        form1.TxtMessage.Text = ex.Message & vbCrLf & ex.StackTrace
-        Dim ret As DialogResult = form1.ShowDialog()
+        Dim FrmE As New FrmError
+        FrmE.TxtMessage.Text = ex.Message & vbCrLf & ex.StackTrace
+        Dim ret As DialogResult = FrmE.ShowDialog()
     End Sub
 
-    Private Sub Form1_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub FrmSpeaker_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Dim ipath As String
         Dim pos As Integer
         Try
@@ -415,7 +415,7 @@ Public Class FrmSpeaker
     End Sub
 
     Private Sub NotifyThreadProc()
-        Dim NDX As NotifyItem
+        Dim item As NotifyItem
 
         Dim res As Integer
         Try
@@ -424,8 +424,8 @@ Public Class FrmSpeaker
             Do While True
 
                 If NotifyQ.Count > 0 Then
-                    NDX = NotifyQ.Dequeue
-                    ShowNotification(NDX.title, NDX.message)
+                    item = NotifyQ.Dequeue
+                    ShowNotification(item.title, item.message)
                     Thread.Sleep(2000)
                 Else
                     'wait here until a new notification is queued
@@ -944,11 +944,11 @@ Public Class FrmSpeaker
     Public Function SendMessage(ByVal message As String, ByVal ShowBalloon As Boolean) As Integer
         Try
             If ShowBalloon Then
-                Dim ND As New NotifyItem
-                ND.title = "HomeSeer Message"
-                ND.message = message
+                Dim item As New NotifyItem
+                item.title = "HomeSeer Message"
+                item.message = message
 
-                NotifyQ.Enqueue(ND)
+                NotifyQ.Enqueue(item)
                 MREV_Notify.Set()
             End If
 
@@ -1112,11 +1112,11 @@ Public Class FrmSpeaker
     Public Sub SpeakTextLocal(ByVal message As String, ByVal wait As Boolean)
         Try
             If gSpeakBalloon Then
-                Dim ND As New NotifyItem
-                ND.title = "HomeSeer Speaks"
-                ND.message = message
+                Dim item As New NotifyItem
+                item.title = "HomeSeer Speaks"
+                item.message = message
 
-                NotifyQ.Enqueue(ND)
+                NotifyQ.Enqueue(item)
                 MREV_Notify.Set()
             End If
             If gAudioMute = True Then
@@ -1534,7 +1534,7 @@ Public Class FrmSpeaker
         End Try
     End Sub
 
-    Private Sub StartListening_Click_1(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles StartListeningToolStripMenuItem.Click
+    Private Sub StartListeningToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles StartListeningToolStripMenuItem.Click
         Try
             If gVREnabled = False Then
                 MsgBox("Voice recognition is disabled, please enable in the options")

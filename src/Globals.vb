@@ -169,14 +169,14 @@ Module globals
             End If
             ' gWaveDevices must already be filled, for example from GetWavDevices. If it is empty,
             ' the result is 0.
-            For Each babbs As wave_info In gWaveDevices
-                nme = babbs.DeviceName.Trim.ToLower
+            For Each device As wave_info In gWaveDevices
+                nme = device.DeviceName.Trim.ToLower
                 If nme IsNot Nothing AndAlso Len(nme) >= 1 Then
                     If Len(nme) > 23 Then
                         nme = Left(nme, 23)
                     End If
                     If dev_name = nme Then
-                        GetWaveID = babbs.DeviceID
+                        GetWaveID = device.DeviceID
                         Exit Function
                     End If
                 End If
@@ -417,7 +417,7 @@ Module globals
 
 #Region "Windows INI Settings"
 
-    Public Sub SaveINISetting(ByRef loc_Renamed As String, ByRef section As String, ByRef key As String, ByVal Value As Object)
+    Public Sub SaveINISetting(ByRef appName As String, ByRef section As String, ByRef key As String, ByVal Value As Object)
         Dim w_Value As String = ""
         ' Failures while writing are ignored, and nothing tells the caller that a value was not
         ' saved.
@@ -428,7 +428,7 @@ Module globals
         giniFile.INIFile = Application.StartupPath & "\" & "Config\Speaker.ini"
         giniFile.WriteFile(section, key, w_Value)
     End Sub
-    Public Function GetINISetting(ByRef loc_Renamed As String, ByRef section As String, ByRef key As String, Optional ByRef default_Renamed As String = "") As String
+    Public Function GetINISetting(ByRef appName As String, ByRef section As String, ByRef key As String, Optional ByRef defaultValue As String = "") As String
         Dim x As String = ""
         Try
             giniFile.INIFile = Application.StartupPath & "\Config\Speaker.ini"
@@ -437,11 +437,11 @@ Module globals
             ' saved as an empty string therefore comes back as the default, for example an empty
             ' gConnectionUser restores as "default".
             If x = "" Then
-                x = default_Renamed
+                x = defaultValue
             End If
             Return x
         Catch ex As Exception
-            MsgBox("Error with GetINISetting for " & loc_Renamed & ", Sec:" & section & ", Key:" & key & ": " & ex.Message)
+            MsgBox("Error with GetINISetting for " & appName & ", Sec:" & section & ", Key:" & key & ": " & ex.Message)
             Return ""
         End Try
     End Function

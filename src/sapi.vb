@@ -6,7 +6,7 @@ Imports System.IO
 Public Class sapi
     Private WithEvents gSP As SpeechLib.SpVoice
     Private WithEvents RecoContext As SpeechLib.SpInProcRecoContext
-    Dim Recognizer_t As SpeechLib.ISpeechRecognizer
+    Dim Recognizer As SpeechLib.ISpeechRecognizer
     Dim Token As SpeechLib.ISpeechObjectToken
     Dim Grammar As SpeechLib.ISpeechRecoGrammar
     Dim tokenObject As SpeechLib.SpObjectToken ' set a currently selected Token
@@ -366,13 +366,13 @@ Public Class sapi
         Try
             ' The in-process recognizer has no audio input until one is assigned. Here it uses the
             ' default token of the AudioInput category.
-            Recognizer_t = New SpeechLib.SpInprocRecognizer
+            Recognizer = New SpeechLib.SpInprocRecognizer
             Dim cat As New SpeechLib.SpObjectTokenCategory
             cat.SetId("HKEY_LOCAL_MACHINE\SOFTWARE\Microsoft\Speech\AudioInput", False)
             Dim t As New SpeechLib.SpObjectToken
             t.SetId(cat.Default)
-            Recognizer_t.AudioInput = t
-            RecoContext = CType(Recognizer_t.CreateRecoContext(), SpeechLib.SpInProcRecoContext)
+            Recognizer.AudioInput = t
+            RecoContext = CType(Recognizer.CreateRecoContext(), SpeechLib.SpInProcRecoContext)
 
             ' Only Recognition and FalseRecognition events are raised, matching the two handlers
             ' below.
