@@ -695,7 +695,7 @@ Public Class FrmSpeaker
                         Exit Sub
                     End Try
 
-                    If CDbl(res) <> 10 Then
+                    If CDbl(res) <> SPEAKER_INTERFACE_VERSION Then
                         MsgBox("This application is the incorrect version and needs to be upgraded before it will communicate with the server", MsgBoxStyle.Critical, "HomeSeer Speaker communication error")
                         End
                     End If

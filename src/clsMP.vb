@@ -123,10 +123,10 @@ Public Class clsMP
             SetSoundCard(SoundCard)
             'mp1 is the primary player used by the application
             'Here we match the players to the window selection and Init those players.
-            'If player = 1 then set the players to this clsMP
-            If player = 1 Then
+            'If player is MEDIA_PLAYER then set the players to this clsMP
+            If player = PlayerToUser.MEDIA_PLAYER Then
                 mp1 = gMainForm.AxWindowsMediaPlayer3
-            ElseIf player = 2 Then
+            ElseIf player = PlayerToUser.WAVE_PLAYER Then
                 mp1 = gMainForm.AxWindowsMediaPlayer4
             Else
                 ' Returns without calling RestoreSoundCard, so the card set above stays in place.

@@ -220,7 +220,7 @@ Public Class sapi
             End If
 
             'replace the en-us code with our language name
-            If VRLanguageID <> "10332" Then
+            If VRLanguageID <> "1033" Then
                 ' LANGID in the grammar is hexadecimal. 1033 becomes 409 and 1031 becomes 407.
                 Grammar = Grammar.Replace("LANGID=""409""", "LANGID=""" & Hex(Val(VRLanguageID)) & """")
             End If
@@ -250,7 +250,7 @@ Public Class sapi
 
         ' The previous mode is saved only when leaving an active mode, so repeated
         ' MODE_NOT_LISTENING calls do not overwrite it with 0.
-        If mode = listen_modes.MODE_NOT_LISTENING And Me.ListenMode <> 0 Then
+        If mode = listen_modes.MODE_NOT_LISTENING And Me.ListenMode <> listen_modes.MODE_NOT_LISTENING Then
             Me.LastListenMode = Me.ListenMode
         End If
 
@@ -468,7 +468,7 @@ Public Class sapi
     End Sub
     Public Sub StartListening(ByVal force As Boolean)
         If gVREnabled = False Then Exit Sub
-        If Me.ListenMode <> 0 Or force = True Then
+        If Me.ListenMode <> listen_modes.MODE_NOT_LISTENING Or force = True Then
             If Me.ActuallyListening = False Then
                 Try
                     If gFatalProblem = True Then
@@ -760,12 +760,11 @@ Public Class sapi
 
 
     ''' <summary>
-    ''' Disabling stops repeated firing. A ListenMode of 0 means not listening, and then the mode is
-    ''' left alone.
+    ''' Disabling stops repeated firing. In MODE_NOT_LISTENING the mode is left alone.
     ''' </summary>
     Private Sub TmrCommands_Elapsed(ByVal sender As Object, ByVal e As System.Timers.ElapsedEventArgs) Handles TmrCommands.Elapsed
         TmrCommands.Enabled = False
-        If Me.ListenMode <> 0 Then
+        If Me.ListenMode <> listen_modes.MODE_NOT_LISTENING Then
             SetListenMode(listen_modes.MODE_ATTENTION)
         End If
     End Sub
