@@ -126,7 +126,7 @@ Public Class FrmSpeaker
         ex = e.ExceptionObject
         Dim FrmE As New FrmError
         FrmE.TxtMessage.Text = ex.Message & vbCrLf & ex.StackTrace
-        Dim ret As DialogResult = FrmE.ShowDialog()
+        FrmE.ShowDialog()
     End Sub
 
     Private Sub MYThreadHandler(ByVal sender As Object, ByVal e As System.Threading.ThreadExceptionEventArgs)
@@ -135,7 +135,7 @@ Public Class FrmSpeaker
 
         Dim FrmE As New FrmError
         FrmE.TxtMessage.Text = ex.Message & vbCrLf & ex.StackTrace
-        Dim ret As DialogResult = FrmE.ShowDialog()
+        FrmE.ShowDialog()
     End Sub
 
     Private Sub FrmSpeaker_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
@@ -417,7 +417,6 @@ Public Class FrmSpeaker
     Private Sub NotifyThreadProc()
         Dim item As NotifyItem
 
-        Dim res As Integer
         Try
 
 
@@ -429,8 +428,8 @@ Public Class FrmSpeaker
                     Thread.Sleep(2000)
                 Else
                     'wait here until a new notification is queued
-                    res = MREV_Notify.WaitOne()
-                    res = MREV_Notify.Reset()
+                    MREV_Notify.WaitOne()
+                    MREV_Notify.Reset()
                 End If
 
             Loop
@@ -566,16 +565,14 @@ Public Class FrmSpeaker
     Function GetEmbeddedIcon(ByVal strName As String) As Icon
         Try
             Dim s = System.Reflection.Assembly.GetExecutingAssembly().GetManifestResourceStream(strName)
-            Dim temp As New System.Drawing.Icon(s)
-            Return temp
+            Return New System.Drawing.Icon(s)
         Catch ex As Exception
             Return Nothing
         End Try
     End Function
 
     Function GetListOfEmbeddedResources() As Array
-        Dim names As Array = System.Reflection.Assembly.GetExecutingAssembly().GetManifestResourceNames
-        Return names
+        Return System.Reflection.Assembly.GetExecutingAssembly().GetManifestResourceNames
     End Function
 
 
@@ -701,7 +698,6 @@ Public Class FrmSpeaker
                     End If
 
                     Dim res_string As String
-                    res_string = ""
                     If (svr.ToLower = "localhost") Or (svr = "127.0.0.1") Then 'Local
 
                         res_string = gSpeakHost.Connect(gLocalHostName, gInstanceName, System.Net.IPAddress.Loopback.ToString, gConnectionUser, gConnectionPassword)
@@ -1178,9 +1174,7 @@ Public Class FrmSpeaker
 
             filename2 = GetFileFromServer(filename, fsize)
             i = InStrRev(filename2, "\")
-            Dim tf As String
-            tf = Mid(filename2, i + 1)
-            WriteLog("Playing media file: " & tf)
+            WriteLog("Playing media file: " & Mid(filename2, i + 1))
 
             gMediaPlayer.FilenameSet(filename2)
             gMediaPlayer.Play()
@@ -1211,15 +1205,11 @@ Public Class FrmSpeaker
     End Function
 
     Public Function MEDIAFunctionLocal(ByVal operation As HomeSeerAPI.media_operation_values, ByVal p As String) As String
-        Dim l As Long
-
-
         MEDIAFunctionLocal = ""
         Try
             Select Case operation
                 Case media_operation_values.MEDIA_VOLUME_GET
-                    l = gMediaPlayer.VolumeGet
-                    MEDIAFunctionLocal = CStr(l)
+                    MEDIAFunctionLocal = CStr(gMediaPlayer.VolumeGet)
                 Case media_operation_values.MEDIA_STATUS_GET
                     MEDIAFunctionLocal = CStr(gMediaPlayer.IsPlaying)
                 Case media_operation_values.MEDIA_MUTE
@@ -1266,12 +1256,10 @@ Public Class FrmSpeaker
     End Function
 
     Public Function SetVoiceLocal(ByVal voice As String) As Short
-        Dim dev2 As String
         SetVoiceLocal = 0
         Try
             For Each Token In gsapi.GetVoiceList
-                dev2 = Token.GetDescription(0)
-                If UCase(dev2) = voice.ToUpper Then
+                If UCase(Token.GetDescription(0)) = voice.ToUpper Then
                     gsapi.SetVoice(Token.GetDescription(0))
                     SetVoiceLocal = 1
                     Exit Function
@@ -1317,10 +1305,8 @@ Public Class FrmSpeaker
             If Not spTemp.TTSInitialized Then
                 spTemp.InitTTS()
             End If
-            Dim dev As String
             For Each Token In spTemp.GetVoiceList
-                dev = Token.GetDescription(0)
-                If UCase(dev) = voice.ToUpper Then
+                If UCase(Token.GetDescription(0)) = voice.ToUpper Then
                     spVoice.Voice = Token
                     WriteLog("Voice was set to " & Token.GetDescription(0))
                     Exit For

@@ -131,7 +131,7 @@ Module globals
                     waveOutGetDevCaps(uDevice, waveCaps, 56)
                     Dim wInfo As New wave_info
                     wInfo.DeviceID = uDevice
-                    wInfo.DeviceName = CStr(waveCaps.szPname)
+                    wInfo.DeviceName = waveCaps.szPname
                     wavecol.Add(wInfo)
                     uDevice += 1
                 Loop Until uDevice = numDevs
@@ -150,7 +150,6 @@ Module globals
     End Class
 
     Public Function GetWaveID(ByVal device_name As String) As Integer
-        Dim tst As Integer = 0
         Dim dev_name As String = ""
         Dim nme As String = ""
         Try
@@ -180,7 +179,6 @@ Module globals
                         Exit Function
                     End If
                 End If
-                tst += 1
             Next
         Catch ex As Exception
         End Try
@@ -228,7 +226,6 @@ Module globals
             SaveINISetting("HomeSeer Speaker", hc_title & "-Settings", "lMainHeight", lMainHeight)
             SaveINISetting("HomeSeer Speaker", hc_title & "-Settings", "gCommandTimeout", gCommandTimeout)
             SaveINISetting("HomeSeer Speaker", hc_title & "-Settings", "gConnectionUser", gConnectionUser)
-            Value = ""
             ' The password is stored as EReal output, then hex-encoded. RestoreInstance undoes
             ' this in reverse order: DecodeHex first, then DReal.
             Value = CAPI2.Spkr_Connect.EReal(gConnectionPassword)
@@ -341,13 +338,13 @@ Module globals
             gLastListeningMode = CType(GetINISetting("HomeSeer Speaker", hc_title & "-Settings", "gLastListeningMode", 0), sapi.listen_modes)
             gAutoConnect = CBool(GetINISetting("HomeSeer Speaker", hc_title & "-Settings", "gAutoConnect", "True"))
             gConnectLocal = CBool(GetINISetting("HomeSeer Speaker", hc_title & "-Settings", "gConnectLocal", "True"))
-            gServer = CStr(GetINISetting("HomeSeer Speaker", hc_title & "-Settings", "gServer", ""))
-            gPortNumber = CStr(GetINISetting("HomeSeer Speaker", hc_title & "-Settings", "gPortNumber", "10401"))
+            gServer = GetINISetting("HomeSeer Speaker", hc_title & "-Settings", "gServer", "")
+            gPortNumber = GetINISetting("HomeSeer Speaker", hc_title & "-Settings", "gPortNumber", "10401")
             gIsListening = CBool(GetINISetting("HomeSeer Speaker", hc_title & "-Settings", "gIsListening", "False"))
             gSpeakFalseVR = CBool(GetINISetting("HomeSeer Speaker", hc_title & "-Settings", "gSpeakFalseVR", "True"))
             gVREnabled = CBool(GetINISetting("HomeSeer Speaker", hc_title & "-Settings", "gVREnabled", "True"))
-            gTTSVoice = CStr(GetINISetting("HomeSeer Speaker", hc_title & "-Settings", "gTTSVoice", "Microsoft Mary"))
-            gTTSDevice = CStr(GetINISetting("HomeSeer Speaker", hc_title & "-Settings", "gTTSDevice", ""))
+            gTTSVoice = GetINISetting("HomeSeer Speaker", hc_title & "-Settings", "gTTSVoice", "Microsoft Mary")
+            gTTSDevice = GetINISetting("HomeSeer Speaker", hc_title & "-Settings", "gTTSDevice", "")
             gTTSSpeed = CInt(Val(GetINISetting("HomeSeer Speaker", hc_title & "-Settings", "gTTSSpeed", 0)))
             ' CInt throws on non-numeric text. The Catch then skips every remaining read, and
             ' those globals keep their earlier values. gTTSSpeed and gTTSVolume use Val, so bad
@@ -357,14 +354,13 @@ Module globals
             gSpeakBalloon = CBool(GetINISetting("HomeSeer Speaker", hc_title & "-Settings", "gSpeakBalloon", "True"))
             ' Whitespace around the stored value is trimmed before CBool.
             gStartMinimized = CBool(GetINISetting("HomeSeer Speaker", hc_title & "-Settings", "gStartMinimized", "False").Trim)
-            gAttentionPhrase = CStr(GetINISetting("HomeSeer Speaker", hc_title & "-Settings", "gAttentionPhrase", ""))
-            gYesPhrase = CStr(GetINISetting("HomeSeer Speaker", hc_title & "-Settings", "gYesPhrase", "+yes ?please"))
-            gNoPhrase = CStr(GetINISetting("HomeSeer Speaker", hc_title & "-Settings", "gNoPhrase", "+no ?thank ?you"))
-            gDoNotUnderstand = CStr(GetINISetting("HomeSeer Speaker", hc_title & "-Settings", "gDoNotUnderstand", "I don't understand"))
-            gAttentionAckPhrase = CStr(GetINISetting("HomeSeer Speaker", hc_title & "-Settings", "gAttentionAckPhrase", ""))
-            gIgnorePhrase = CStr(GetINISetting("HomeSeer Speaker", hc_title & "-Settings", "gIgnorePhrase", ""))
-            gIgnoreAckPhrase = CStr(GetINISetting("HomeSeer Speaker", hc_title & "-Settings", "gIgnoreAckPhrase", ""))
-            Value = ""
+            gAttentionPhrase = GetINISetting("HomeSeer Speaker", hc_title & "-Settings", "gAttentionPhrase", "")
+            gYesPhrase = GetINISetting("HomeSeer Speaker", hc_title & "-Settings", "gYesPhrase", "+yes ?please")
+            gNoPhrase = GetINISetting("HomeSeer Speaker", hc_title & "-Settings", "gNoPhrase", "+no ?thank ?you")
+            gDoNotUnderstand = GetINISetting("HomeSeer Speaker", hc_title & "-Settings", "gDoNotUnderstand", "I don't understand")
+            gAttentionAckPhrase = GetINISetting("HomeSeer Speaker", hc_title & "-Settings", "gAttentionAckPhrase", "")
+            gIgnorePhrase = GetINISetting("HomeSeer Speaker", hc_title & "-Settings", "gIgnorePhrase", "")
+            gIgnoreAckPhrase = GetINISetting("HomeSeer Speaker", hc_title & "-Settings", "gIgnoreAckPhrase", "")
             Value = GetINISetting("HomeSeer Speaker", hc_title & "-Settings", "gConnectionPassword", "")
             ' An empty stored password becomes "default". A decoded value starting with "CLIENT"
             ' in any case goes through DReal. Any other value is decrypted with CryptoAPI and
@@ -378,13 +374,11 @@ Module globals
                     Value = CAPI2.Spkr_Connect.DReal(Value)
                 Else
                     Value = CryptoAPI.DecryptData(Value, "LEGACY_KEY_PLACEHOLDER")
-                    Dim tvalue As String = ""
-                    tvalue = CAPI2.Spkr_Connect.EReal(Value)
-                    SaveINISetting("HomeSeer Speaker", hc_title & "-Settings", "gConnectionPassword", EncodeHexUTF8(tvalue))
+                    SaveINISetting("HomeSeer Speaker", hc_title & "-Settings", "gConnectionPassword", EncodeHexUTF8(CAPI2.Spkr_Connect.EReal(Value)))
                 End If
             End If
             gConnectionPassword = Value
-            gConnectionUser = CStr(GetINISetting("HomeSeer Speaker", hc_title & "-Settings", "gConnectionUser", "default"))
+            gConnectionUser = GetINISetting("HomeSeer Speaker", hc_title & "-Settings", "gConnectionUser", "default")
             lMainLeft = CInt(GetINISetting("HomeSeer Speaker", hc_title & "-Settings", "lMainLeft", "56"))
             lMainTop = CInt(GetINISetting("HomeSeer Speaker", hc_title & "-Settings", "lMainTop", "68"))
             lMainWidth = CInt(GetINISetting("HomeSeer Speaker", hc_title & "-Settings", "lMainWidth", "600"))
@@ -457,22 +451,19 @@ Module globals
 
         Dim sb As New System.Text.StringBuilder
         Dim i As Integer
-        Dim b As Byte
         ' The preamble is written first so that DecodeHex picks UTF-8 instead of the system
         ' default encoding.
         Dim preamble() As Byte = System.Text.Encoding.UTF8.GetPreamble
         For i = 0 To preamble.Length - 1
-            b = preamble(i)
             ' Hex() drops leading zeros, so byte 10 would come out as "A". Padding makes it "0A",
             ' and DecodeHex depends on every byte being exactly two characters.
-            sb.Append(Hex(b).PadLeft(2, "0"c))
+            sb.Append(Hex(preamble(i)).PadLeft(2, "0"c))
         Next
 
         Dim bytes() As Byte = System.Text.Encoding.UTF8.GetBytes(txt)
         Dim c As Integer
         For c = 0 To bytes.Length - 1
-            Dim bc As Byte = bytes(c)
-            sb.Append(Hex(bc).PadLeft(2, "0"c))
+            sb.Append(Hex(bytes(c)).PadLeft(2, "0"c))
         Next
         System.Threading.Thread.CurrentThread.CurrentCulture = oldc
         Return sb.ToString
@@ -498,7 +489,7 @@ Module globals
 
         For i As Integer = 1 To Len(txt) - 1 Step 2
             ' The index is (i - 1) / 2, so i = 1, 3, 5 fills a(0), a(1), a(2).
-            a(CInt((((i - 1) / 2))) + 0) = Convert.ToByte(Mid(txt, i, 2), 16)
+            a(CInt((i - 1) / 2)) = Convert.ToByte(Mid(txt, i, 2), 16)
         Next
 
         ' The three bytes checked here are the UTF-8 preamble (EF BB BF) that EncodeHexUTF8 always

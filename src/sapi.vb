@@ -185,7 +185,7 @@ Public Class sapi
     ''' </summary>
     Public Function GetSpeed() As Integer
         Try
-            Return CInt(Me.gSP.Rate)
+            Return Me.gSP.Rate
         Catch ex As Exception
         End Try
     End Function
