@@ -5,15 +5,15 @@ Imports HSCF.Communication.Scs.Communication.EndPoints.Tcp
 Imports HSCF.Communication.ScsServices.Client
 Imports HSCF.Communication.ScsServices.Service
 
-''' <summary>W2, W3 and C12: Speaker.exe beside the server stand-in, as a user runs them.</summary>
+''' <summary>Connecting, staying connected and the log: Speaker.exe beside the server stand-in, as a user runs them.</summary>
 Public Class ConnectionTests
 
     <Fact>
-    Public Sub W2_LogsInAndRetriesWhileThePasswordIsWrong()
+    Public Sub LogsInAndRetriesWhileThePasswordIsWrong()
         Using r As New Rig
-            Rig.Seed("W2", "gAutoConnectTimeout", "1")
+            Rig.Seed("Login", "gAutoConnectTimeout", "1")
             r.StartServer("--password other")
-            r.StartSpeaker("W2")
+            r.StartSpeaker("Login")
             Dim first As Integer = Rig.WaitFor(r.ServerLines, "CALL Connect(")
             Rig.WaitFor(r.ServerLines, "CALL Connect(", first + 1)
             Assert.DoesNotContain(r.ServerLines.ToArray, Function(l) l.Contains("GetTestNumber"))
@@ -22,15 +22,15 @@ Public Class ConnectionTests
             Dim from As Integer = Rig.Count(r.ServerLines)
             r.StartServer()
             Dim login As Integer = Rig.WaitFor(r.ServerLines, "CALL Connect(", from)
-            Assert.Contains("""W2"", ""127.0.0.1"", ""default""", r.ServerLines(login))
+            Assert.Contains("""Login"", ""127.0.0.1"", ""default""", r.ServerLines(login))
             Rig.WaitFor(r.ServerLines, "CALL GetTestNumber()", login)
             Rig.WaitFor(r.ServerLines, "CALL SetAttentionPhrases(""computer"", ""yes sire""", login)
-            Assert.Equal("HomeSeer Speaker - Host: " & Net.Dns.GetHostName() & ":W2", r.Type("get_Text"))
+            Assert.Equal("HomeSeer Speaker - Host: " & Net.Dns.GetHostName() & ":Login", r.Type("get_Text"))
         End Using
     End Sub
 
     <Fact>
-    Public Sub W2_ConnectsOnThePortSetInOptions()
+    Public Sub ConnectsOnThePortSetInOptions()
         Using r As New Rig
             Rig.Seed("Port", "gPortNumber", "10402")
             r.StartServer("--port 10402")
@@ -41,11 +41,11 @@ Public Class ConnectionTests
     End Sub
 
     <Fact>
-    Public Sub W3_ReconnectsAfterADroppedConnectionAForcedDisconnectAndALostRecord()
+    Public Sub ReconnectsAfterADroppedConnectionAForcedDisconnectAndALostRecord()
         Using r As New Rig
-            Rig.Seed("W3", "gAutoConnectTimeout", "1")
+            Rig.Seed("Reconnect", "gAutoConnectTimeout", "1")
             r.StartServer()
-            r.StartSpeaker("W3")
+            r.StartSpeaker("Reconnect")
             Rig.WaitFor(r.ServerLines, "CALL SetAttentionPhrases(")
 
             r.StopServer()
@@ -66,7 +66,7 @@ Public Class ConnectionTests
     End Sub
 
     <Fact>
-    Public Sub C12_WriteLogFromTheServerShowsInTheWindowsLog()
+    Public Sub WriteLogFromTheServerShowsInTheWindowsLog()
         Dim service As New SpeakerServer.SpeechService
         Dim app As New ScsServiceApplication(New ScsTcpEndPoint("127.0.0.1", 10412), service)
         app.Start()

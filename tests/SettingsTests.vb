@@ -2,7 +2,7 @@ Imports System.Security.Cryptography
 Imports System.Text
 Imports Speaker
 
-''' <summary>W1 and W8 through the settings code itself, and the rules they rest on.</summary>
+''' <summary>Start and exit through the settings code itself, and the rules they rest on.</summary>
 Public Class SettingsTests
 
     Private Shared ReadOnly IniPath As String = Path.Combine(Rig.Folder, "Config", "Speaker.ini")
@@ -12,7 +12,7 @@ Public Class SettingsTests
     End Function
 
     <Fact>
-    Public Sub W1_RestoreInstanceWritesFirstStartDefaultsOnceAndRestoresSettings()
+    Public Sub RestoreInstanceWritesFirstStartDefaultsOnceAndRestoresSettings()
         Dim name As String = "First" & Guid.NewGuid.ToString("N")
         RestoreInstance(name)
         Assert.Equal("computer", Stored(name, "gAttentionPhrase"))
@@ -29,7 +29,7 @@ Public Class SettingsTests
     End Sub
 
     <Fact>
-    Public Sub W8_SaveSettingsIsReadBackWithTheEncryptedPassword()
+    Public Sub SaveSettingsIsReadBackWithTheEncryptedPassword()
         Dim name As String = "Saved" & Guid.NewGuid.ToString("N")
         gInstanceName = name
         gWavePlayer = New clsMP
@@ -57,7 +57,7 @@ Public Class SettingsTests
     End Sub
 
     <Fact>
-    Public Sub W8_LegacyPasswordIsReadAndSavedAgainInTheClientForm()
+    Public Sub LegacyPasswordIsReadAndSavedAgainInTheClientForm()
         Dim name As String = "Legacy" & Guid.NewGuid.ToString("N")
         Dim legacy As String
         Using md5 As MD5 = MD5.Create(), des As TripleDES = TripleDES.Create()

@@ -37,7 +37,7 @@ Public Class SpeakerFixture
     End Sub
 End Class
 
-''' <summary>C1..C10, W4 and W10: what the server asks of the speaker, typed on the stand-in.</summary>
+''' <summary>What the server asks of the speaker, typed on the stand-in.</summary>
 Public Class SpeakingTests
     Implements IClassFixture(Of SpeakerFixture)
     Private ReadOnly f As SpeakerFixture
@@ -59,7 +59,7 @@ Public Class SpeakingTests
     End Function
 
     <Fact>
-    Public Sub C1_SpeakTextSpeaksAndSaysSpeakDoneWhenFinished()
+    Public Sub SpeakTextSpeaksAndSaysSpeakDoneWhenFinished()
         Dim s As Integer = From(), h As Integer = Heard()
         r.Type("SpeakText ""the garage door is open"" False")
         Assert.Equal("True", r.Type("IsBusy"))
@@ -70,7 +70,7 @@ Public Class SpeakingTests
     End Sub
 
     <Fact>
-    Public Sub C2_PlayWaveFileFetchesTheFilePlaysItAndSaysSpeakDone()
+    Public Sub PlayWaveFileFetchesTheFilePlaysItAndSaysSpeakDone()
         Dim tone As String = f.MakeFile("tone.wav", seconds:=2)
         Dim s As Integer = From(), h As Integer = Heard()
         r.Type("PlayWaveFile " & tone & " 88244")
@@ -86,7 +86,7 @@ Public Class SpeakingTests
     End Sub
 
     <Fact>
-    Public Sub C2_FilesAreFetchedInPartsOf100000ByteForByte()
+    Public Sub FilesAreFetchedInPartsOf100000ByteForByte()
         For Each size As Integer In {100000, 100001, 200000}
             Dim name As String = "part" & size & ".bin"
             Dim file As String = f.MakeFile(name, size:=size)
@@ -103,7 +103,7 @@ Public Class SpeakingTests
     End Sub
 
     <Fact>
-    Public Sub C2_TheCachedFileIsFetchedAgainOnlyWhenNewerOnTheServerOrEmpty()
+    Public Sub TheCachedFileIsFetchedAgainOnlyWhenNewerOnTheServerOrEmpty()
         Dim file As String = f.MakeFile("cached.bin", size:=5000)
         Dim fetches As Func(Of Integer, Integer) = Function(s) r.ServerLines.Skip(s).Count(Function(l) l.StartsWith("CALL GetFilePart("))
         Dim s0 As Integer = From()
@@ -126,7 +126,7 @@ Public Class SpeakingTests
     End Sub
 
     <Fact>
-    Public Sub C3_MediaPlayAndEachMediaFunction()
+    Public Sub MediaPlayAndEachMediaFunction()
         Dim song As String = f.MakeFile("song.wav", seconds:=3)
         Dim h As Integer = Heard()
         r.Type("MEDIAPlay " & song & " 132344")
@@ -152,7 +152,7 @@ Public Class SpeakingTests
     End Sub
 
     <Fact>
-    Public Sub C4_SpeakToFileWritesTheSpeechIntoAWaveFile()
+    Public Sub SpeakToFileWritesTheSpeechIntoAWaveFile()
         Dim target As String = Path.Combine(f.Files, "spoken.wav")
         r.Type("SpeakToFile ""one two three four five six seven eight"" " & target)
         Dim seconds As Double = SpeechLib.SpVoice.WaveSeconds(target)
@@ -164,7 +164,7 @@ Public Class SpeakingTests
     End Sub
 
     <Fact>
-    Public Sub C5_MutedSpeechAndWavesAreNotPlayedButStillReported()
+    Public Sub MutedSpeechAndWavesAreNotPlayedButStillReported()
         r.Type("MuteAudio")
         Assert.Equal("True", r.Type("GetMuteStatus"))
         Dim tone As String = f.MakeFile("muted.wav", seconds:=1)
@@ -181,7 +181,7 @@ Public Class SpeakingTests
     End Sub
 
     <Fact>
-    Public Sub W4_TheMuteButtonTogglesMute()
+    Public Sub TheMuteButtonTogglesMute()
         Rig.Click(225, 128)
         Assert.Equal("True", r.Type("GetMuteStatus"))
         Dim h As Integer = Heard()
@@ -193,7 +193,7 @@ Public Class SpeakingTests
     End Sub
 
     <Fact>
-    Public Sub C6_SetVolumeTakesZeroToHundredOnly()
+    Public Sub SetVolumeTakesZeroToHundredOnly()
         r.Type("SetVolume 40")
         Assert.Equal("40", r.Type("GetVolume"))
         r.Type("SetVolume 150")
@@ -201,7 +201,7 @@ Public Class SpeakingTests
     End Sub
 
     <Fact>
-    Public Sub C7_PausedSpeechWaitsAndStopSpeakingCutsItShort()
+    Public Sub PausedSpeechWaitsAndStopSpeakingCutsItShort()
         Dim s As Integer = From()
         r.Type("SpeakText ""this is a long sentence that takes the speaker several seconds to say from its beginning to its very end"" False")
         Assert.Equal("12", r.Type("GetPauseStatus"))
@@ -217,7 +217,7 @@ Public Class SpeakingTests
     End Sub
 
     <Fact>
-    Public Sub C8_SendMessageShowsABalloonOnlyWhenAsked()
+    Public Sub SendMessageShowsABalloonOnlyWhenAsked()
         Rig.Until(Function() Not Rig.BalloonShown(), 60)
         Assert.Equal("0", r.Type("SendMessage ""quietly logged"" False"))
         Thread.Sleep(1000)
@@ -228,7 +228,7 @@ Public Class SpeakingTests
     End Sub
 
     <Fact>
-    Public Sub W10_SpokenTextShowsABalloon()
+    Public Sub SpokenTextShowsABalloon()
         Rig.Until(Function() Not Rig.BalloonShown(), 60)
         r.Type("SpeakText ""a balloon for this"" False")
         Thread.Sleep(1000)
@@ -236,7 +236,7 @@ Public Class SpeakingTests
     End Sub
 
     <Fact>
-    Public Sub C9_VoiceAndSpeed()
+    Public Sub VoiceAndSpeed()
         Assert.Equal("1", r.Type("SetVoice ""German"""))
         Assert.Equal("German", r.Type("GetVoiceName"))
         Assert.Equal("0", r.Type("SetVoice ""No Such Voice"""))

@@ -16,7 +16,7 @@ Public Class VoiceFixture
     End Sub
 End Class
 
-''' <summary>W5, V1 and C11: listening, the grammar, attention, commands and confirmation.</summary>
+''' <summary>Listening, the grammar, attention, commands and confirmation.</summary>
 Public Class VoiceTests
     Implements IClassFixture(Of VoiceFixture), IDisposable
     Private ReadOnly r As Rig
@@ -59,7 +59,7 @@ Public Class VoiceTests
     End Function
 
     <Fact>
-    Public Sub V1_AttentionThenACommandAnUnknownSentenceAndTheIgnorePhrase()
+    Public Sub AttentionThenACommandAnUnknownSentenceAndTheIgnorePhrase()
         Assert.Contains(Hear("Computer"), Spoken("yes sire"))
         Assert.Equal("2", r.Type("GetListenMode"))
         Assert.Contains(Hear("turn on the lights"), Recognized("turn on the lights", 1))
@@ -70,7 +70,7 @@ Public Class VoiceTests
     End Sub
 
     <Fact>
-    Public Sub V1_NoCommandForTheCommandTimeoutReturnsToAttention()
+    Public Sub NoCommandForTheCommandTimeoutReturnsToAttention()
         Hear("computer")
         Assert.Equal("2", r.Type("GetListenMode"))
         Thread.Sleep(8500)
@@ -79,7 +79,7 @@ Public Class VoiceTests
     End Sub
 
     <Fact>
-    Public Sub V1_ConfirmationReportsYesAndNo()
+    Public Sub ConfirmationReportsYesAndNo()
         r.Type("SetVRState CONFIRM")
         Assert.Contains(Hear("yes please"), Recognized("yes", 94001))
         Assert.Contains(Hear("no thank you"), Recognized("no", 94002))
@@ -108,7 +108,7 @@ Public Class VoiceTests
     End Sub
 
     <Fact>
-    Public Sub W5_TheListenButtonAndTheRecognitionMenuToggleListening()
+    Public Sub TheListenButtonAndTheRecognitionMenuToggleListening()
         r.Type("StopListen")
         r.Type("SetListenMode 0")
         Rig.Click(225, 162)
@@ -127,7 +127,7 @@ Public Class VoiceTests
     End Sub
 
     <Fact>
-    Public Sub C11_ListeningCallsAndVRChangedRebuildsTheGrammar()
+    Public Sub ListeningCallsAndVRChangedRebuildsTheGrammar()
         r.Type("StopListen")
         Assert.Equal("False", r.Type("GetListenStatus"))
         r.Type("StartListen")
@@ -159,7 +159,7 @@ End Class
 Public Class VoiceOptionTests
 
     <Fact>
-    Public Sub W5_WithRecognitionDisabledAMessageSaysSo()
+    Public Sub WithRecognitionDisabledAMessageSaysSo()
         Using r As New Rig
             Rig.Seed("NoVoice", "lMainLeft", "0", "lMainTop", "0", "gVREnabled", "False")
             r.StartServer()

@@ -2,7 +2,7 @@ Imports System.Reflection
 Imports System.Threading
 Imports System.Windows.Forms
 
-''' <summary>W6..W9 and W11: the window's own jobs, clicked as a person does.</summary>
+''' <summary>The window's own jobs, clicked as a person does.</summary>
 Public Class WindowTests
 
     Private Shared ReadOnly Ini As New CiniFile With {.INIFile = Path.Combine(Rig.Folder, "Config", "Speaker.ini")}
@@ -33,7 +33,7 @@ Public Class WindowTests
     End Sub
 
     <Fact>
-    Public Sub W6_OptionsSavesAndAppliesKeepsANonNumericTimeoutCancelsAndSpeaksASample()
+    Public Sub OptionsSavesAndAppliesKeepsANonNumericTimeoutCancelsAndSpeaksASample()
         Using r As New Rig
             Rig.Seed("Opts", "lMainLeft", "0", "lMainTop", "0", "gAutoConnectTimeout", "1", "gShowMediaControls", "False",
                      "gAttentionPhrase", "computer", "gPortNumber", "10401")
@@ -74,7 +74,7 @@ Public Class WindowTests
     End Sub
 
     <Fact>
-    Public Sub W7_HelpAboutOpensTheAboutBox()
+    Public Sub HelpAboutOpensTheAboutBox()
         Using r As New Rig
             Rig.Seed("About", "lMainLeft", "0", "lMainTop", "0")
             r.StartSpeaker("About")
@@ -88,7 +88,7 @@ Public Class WindowTests
     End Sub
 
     <Fact>
-    Public Sub W8_FileExitSavesTheSettingsAndEnds()
+    Public Sub FileExitSavesTheSettingsAndEnds()
         Using r As New Rig
             Rig.Seed("Leave", "lMainLeft", "0", "lMainTop", "0", "MediaVolume", "")
             r.StartSpeaker("Leave")
@@ -101,7 +101,7 @@ Public Class WindowTests
     End Sub
 
     <Fact>
-    Public Sub W9_StartMinimizedStartsHidden()
+    Public Sub StartMinimizedStartsHidden()
         Using r As New Rig
             Rig.Seed("Hidden", "gStartMinimized", "True")
             r.StartSpeaker("Hidden")
@@ -113,7 +113,7 @@ Public Class WindowTests
 
     ''' <summary>With a window manager and its system tray (tests/jwmrc): the tray icon at 11, 757.</summary>
     <Fact>
-    Public Sub W8_W9_MinimizeHidesTheTrayRestoresAndExitsAndTheCloseBoxSaves()
+    Public Sub MinimizeHidesTheTrayRestoresAndExitsAndTheCloseBoxSaves()
         Dim wm As Process = Process.Start("jwm", "-f """ & Path.Combine(Rig.Folder, "jwmrc") & """")
         Try
             Using r As New Rig
@@ -151,7 +151,7 @@ Public Class WindowTests
     End Sub
 
     <Fact>
-    Public Sub W11_AnUnhandledErrorShowsItsMessageAndStackInFrmError()
+    Public Sub AnUnhandledErrorShowsItsMessageAndStackInFrmError()
         Dim form As FrmSpeaker = FormHost.Form
         Dim handler As MethodInfo = GetType(FrmSpeaker).GetMethod("MYThreadHandler", BindingFlags.NonPublic Or BindingFlags.Instance)
         Dim failure As Exception = Nothing
@@ -169,7 +169,7 @@ Public Class WindowTests
         Dim text As String = CStr(form.Invoke(Function() shown.TxtMessage.Text))
         form.Invoke(Sub() shown.Close())
         Assert.StartsWith("the lights are out" & vbCrLf, text)
-        Assert.Contains("W11_AnUnhandledErrorShowsItsMessageAndStackInFrmError", text)
+        Assert.Contains("AnUnhandledErrorShowsItsMessageAndStackInFrmError", text)
     End Sub
 
 End Class
