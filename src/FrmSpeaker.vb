@@ -958,12 +958,10 @@ Public Class FrmSpeaker
         Dim b As String = ""
         Dim g As Integer
         Dim fn2 As String = ""
-        Dim f_num As Integer
         Dim do_delete As Boolean = False
         Dim start_pos As Integer
         Dim to_go As Integer
 
-        f_num = FreeFile()
         Dim fb As New StringBuilder
 
         Try

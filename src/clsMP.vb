@@ -43,7 +43,6 @@ Public Class clsMP
     Private Sub SetSoundCard(ByVal SoundCard As String)
 
         Dim NumbersOut As Integer
-        Dim SoundCardNumber As Integer
         Dim SoundCardLen As Integer
 
         ' Devices are numbered from 0 to count minus 1; with no devices the loop never runs and
